@@ -238,6 +238,26 @@ Public Class PlanetEngine
         BodyCollection = Nothing
     End Sub
 
+    ''' <summary>
+    ''' Each non-blank line is one body: name, radius, spin, axis tilt, texture, normal map, and for a
+    ''' body that orbits another: parent, ellipse scale x, y, z, orbit speed, orbit radius, orbit tilt
+    ''' x, y, z. Fields are separated by commas; Val reads numbers with a dot whatever the culture.
+    ''' </summary>
     Public Sub LoadPlanetarySystem(ByVal sFilePath As String)
+        Dim vScale As TV_3DVECTOR
+        Dim vTilt As TV_3DVECTOR
+
+        For Each sLine As String In IO.File.ReadAllLines(sFilePath)
+            If sLine.Trim = "" Then Continue For
+            Dim f() As String = sLine.Split(","c)
+
+            AddBody(f(0).Trim, Val(f(1)), Val(f(2)), Val(f(3)), f(4).Trim, f(5).Trim)
+
+            If f.Length > 6 Then
+                vScale.x = Val(f(7)) : vScale.y = Val(f(8)) : vScale.z = Val(f(9))
+                vTilt.x = Val(f(12)) : vTilt.y = Val(f(13)) : vTilt.z = Val(f(14))
+                SetBodyOrbit(f(0).Trim, f(6).Trim, vScale, Val(f(10)), Val(f(11)), vTilt)
+            End If
+        Next
     End Sub
 End Class

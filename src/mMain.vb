@@ -66,10 +66,11 @@ Module mMain
         tvSce.GetCamera.SetLookAt(0, 0, 0)
 
         InitLights()
+        InitEffects()
 
         ' Main runs from the form's Load event, so the form must be shown here before the loop
-        ' starts.
-        frmMain.Show()
+        ' starts. Under Mono, Visible is already True during Load, so it is cleared for Show to work.
+        frmMain.Visible = False : frmMain.Show()
 
         MainLoop()
 
@@ -94,9 +95,11 @@ Module mMain
 
             ' A constant is passed every frame rather than a measured elapsed time.
             SolarSystem.Update(100000)
+            PreDrawEffects()
             tvMain.Clear()
 
             SolarSystem.Render()
+            DrawEffects()
 
             ' send to front buffer
             tvMain.RenderToScreen()
