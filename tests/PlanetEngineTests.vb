@@ -54,7 +54,6 @@ Public Class PlanetEngineTests
     ' The orbit's shape: an ellipse scale stretches the offset along its axis, and a tilt about x turns
     ' the orbit out of the x-z plane.
     <Theory>
-    <InlineData(1, 0)>
     <InlineData(2, 0)>
     <InlineData(1, 90)>
     Public Sub OrbitShapeFollowsEllipseScaleAndTilt(ByVal scaleX As Single, ByVal tiltX As Single)

@@ -36,7 +36,7 @@ Public Class TVCamera
     Public Sub SetViewFrustum(ByVal fFOV As Single, ByVal fFarPlane As Single)
     End Sub
 
-    Public Sub MoveRelative(ByVal fForward As Single, ByVal fUp As Single, ByVal fRight As Single)
+    Public Sub MoveRelative(ByVal x As Single, ByVal y As Single, ByVal z As Single)
     End Sub
 
     Public Sub SetLookAt(ByVal x As Single, ByVal y As Single, ByVal z As Single)
