@@ -5,8 +5,8 @@ Imports System.Math
 
 Public Class PlanetEngine
     'Handles to the 3D instance and mathematics functions
-    Private mMathLib As TVMathLibrary = New TVMATHLIBRARY
-    Private mScene As TVScene = New TVSCENE
+    Private mMathLib As TVMathLibrary = New TVMathLibrary
+    Private mScene As TVScene = New TVScene
     Private mTVMain As TVEngine = New TVEngine
 
     Private mTexture As TVTextureFactory = New TVTextureFactory
@@ -120,7 +120,7 @@ Public Class PlanetEngine
         Dim tempPos As TV_3DVECTOR
 
         'Here we need to figure out how much time has passed to get the movement speed of our planets
-        Dim timePassed As Single = CSng((mTVMain.TickCount() - lFrameTick) / 1000)
+        Dim timePassed As Single = (mTVMain.TickCount() - lFrameTick) / 1000
         lFrameTick = mTVMain.TickCount
 
         'Loop through a single heirarchy level at a time to properly attach and render
@@ -194,7 +194,7 @@ Public Class PlanetEngine
         ' Only x and z of the offset are used, so the y ellipse scale and any y offset have no
         ' effect.
         mTempChild.MoveRelative(vNonRotatedPosition.x, 0, vNonRotatedPosition.z)
-        mTempChild.AttachTo(CType(1, CONST_TV_NODETYPE), 0, 0, True, False)
+        mTempChild.AttachTo(CONST_TV_NODETYPE.TV_NODETYPE_MESH, 0, 0, True, False)
         mTempParent.RotateX(ChildBody.OrbitAxisTilt.x)
         mTempParent.RotateY(ChildBody.OrbitAxisTilt.y)
         mTempParent.RotateZ(ChildBody.OrbitAxisTilt.z)
