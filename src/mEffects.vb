@@ -12,11 +12,11 @@ Module mEffects
         rsGlow = tvSce.CreateRenderSurface(256, 256)
         mGlowEffect.InitGlowEffect(rsGlow)
 
-        Dim d As New TV_COLOR
+        Dim glowColor As New TV_COLOR
 
-        d.r = 2 : d.g = 2 : d.b = 2 : d.a = 1
+        glowColor.r = 2 : glowColor.g = 2 : glowColor.b = 2 : glowColor.a = 1
 
-        mGlowEffect.SetGlowParameters(d, 0.5, 1.5)
+        mGlowEffect.SetGlowParameters(glowColor, 0.5, 1.5)
 
     End Sub
 

@@ -19,9 +19,9 @@ Module mLights
 
         Dim nLight1 As Integer
 
-        Dim tvVec As New TV_3DVECTOR
-        tvVec.z = -1
-        nLight1 = lEng.CreateDirectionalLight(tvVec, 1, 1, 1)
+        Dim lightDirection As New TV_3DVECTOR
+        lightDirection.z = -1
+        nLight1 = lEng.CreateDirectionalLight(lightDirection, 1, 1, 1)
 
 
         ' GetLight fills tvLight from the new light, so fields not set below keep those values

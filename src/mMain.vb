@@ -51,13 +51,13 @@ Module mMain
         SolarSystem.AddBody("moon2", 3.7374, -655.728, 5.5424, "", "")
         SolarSystem.AddBody("moon3", 2.7374, -655.728, 9.5424, "", "")
 
-        Dim tvV As TV_3DVECTOR
-        tvV.x = 1 : tvV.y = 1 : tvV.z = 1
-        Dim tvV2 As TV_3DVECTOR
+        Dim orbitScale As TV_3DVECTOR
+        orbitScale.x = 1 : orbitScale.y = 1 : orbitScale.z = 1
+        Dim orbitTilt As TV_3DVECTOR
 
-        ' Only "moon" gets an explicit orbit. tvV2 is never assigned, so it is passed as all
+        ' Only "moon" gets an explicit orbit. orbitTilt is never assigned, so it is passed as all
         ' zeros.
-        SolarSystem.SetBodyOrbit("moon", "earth", tvV, 655.728, 38.44, tvV2)
+        SolarSystem.SetBodyOrbit("moon", "earth", orbitScale, 655.728, 38.44, orbitTilt)
 
         tvSce.GetCamera.SetViewFrustum(60, 10000)
         ' The camera sits 60 units along z and looks back at the origin, inside the 10000 far
